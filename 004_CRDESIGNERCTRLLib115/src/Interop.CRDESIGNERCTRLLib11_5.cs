@@ -160,6 +160,48 @@ namespace CRDESIGNERCTRLLib11_5 {
     [ComImportAttribute()]
     public interface ICRDesignerCtrl2 : ICRDesignerCtrl {
         
+        [DispIdAttribute(1)]
+        bool DisplayFieldView { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        
+        [DispIdAttribute(2)]
+        bool DisplayToolbar { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        
+        [DispIdAttribute(3)]
+        bool UseIndexForSpeed { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        
+        [DispIdAttribute(4)]
+        bool TranslateDosStrings { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        
+        [DispIdAttribute(5)]
+        bool TranslateDosMemos { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        
+        [DispIdAttribute(6)]
+        CRConvertDateTimeType ConvertDateTimeType { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        
+        [DispIdAttribute(7)]
+        bool ConvertNullFieldToDefault { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        
+        [DispIdAttribute(8)]
+        bool CaseInsensitiveSQLData { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        
+        [DispIdAttribute(9)]
+        bool VerifyOnEveryPrint { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        
+        [DispIdAttribute(10)]
+        bool DisplayRulers { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        
+        [DispIdAttribute(11)]
+        bool DisplayHiddenSections { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        
+        [DispIdAttribute(12)]
+        bool EnableSnapToGrid { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        
+        [DispIdAttribute(13)]
+        bool DisplayGrid { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        
+        [DispIdAttribute(14)]
+        float GridSize { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        
         /// <summary>
         /// Redeclared with the same dispatch ids as the base interface because a COM import
         /// interface needs its full member list in vtable order.
@@ -167,6 +209,15 @@ namespace CRDESIGNERCTRLLib11_5 {
         [DispIdAttribute(15)]
         [MethodImpl(MethodImplOptions.InternalCall)]
         void SaveReport([In] [MarshalAs(UnmanagedType.BStr)] string reportName);
+        
+        [DispIdAttribute(16)]
+        object ReportInfoStream { [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        
+        [DispIdAttribute(17)]
+        object ReportObject { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        
+        [DispIdAttribute(18)]
+        bool EnableHelp { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
         
         [DispIdAttribute(19)]
         [return: MarshalAsAttribute(UnmanagedType.IUnknown)]

@@ -1,7 +1,6 @@
 using DevExpress.XtraGrid.Views.Grid;
 using DevExpress.XtraGrid.Views.BandedGrid;
 using System.Reflection;
-using DevExpress.XtraGrid.Views.Base;
 namespace DevExpress.XtraGrid.Frames {
 	public class XtraGridBandsCopier {
 		BandedGridView  source, destination;

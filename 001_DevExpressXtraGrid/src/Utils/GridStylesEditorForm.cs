@@ -8,10 +8,6 @@ using System.Windows.Forms.Design;
 
 
 using DevExpress.Utils;
-using DevExpress.Skins;
-using DevExpress.XtraEditors.Design.EditorPicker;
-using DevExpress.XtraEditors.Repository;
-using DevExpress.XtraGrid.Views.Base;
 
 namespace DevExpress.XtraGrid.Utils {
     [ToolboxItem(false)]
