@@ -146,6 +146,7 @@ Public Class FrmSort
 
             For i As Integer = 0 To MainProcess.Rows.Count - 1
                 Dim rowMainProcess As DataRow = MainProcess.Rows(i)
+                If bolHasProcesssInfo Then PreProcessID = rowMainProcess("ProcessID") : PreProcessNo = rowMainProcess("ProcessNo") : PreFiscalYear = rowMainProcess("FiscalYear")
                 ' Row i here must describe the same group as MainProcess row i.
                 Dim rowMainProcessMaxID As DataRow = MainProcessMaxID.Rows(i)
 

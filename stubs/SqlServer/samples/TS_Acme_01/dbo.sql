@@ -1,0 +1,1 @@
+CREATE TABLE tblInfo(Name TEXT);
