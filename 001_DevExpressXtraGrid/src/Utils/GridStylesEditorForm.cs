@@ -234,6 +234,8 @@ namespace DevExpress.XtraGrid.Utils {
             listBox1.Focus();
         }
 		void Init() {
+			// Held until Values is filled, so that no row is painted without its value.
+			this.listBox1.BeginUpdate();
 			this.listBox1.Items.Clear();
 			this.listBox1.Values.Clear();
 			// The keys are added to a sorted list, so their order on screen does not follow
@@ -250,6 +252,7 @@ namespace DevExpress.XtraGrid.Utils {
 				string key = this.listBox1.Items[i].ToString();
 				listBox1.Values.Add(styles[key]);
 			}
+			this.listBox1.EndUpdate();
             // Throws when the view has no style entries, because Items[0] does not exist.
             listBox1.SelectedItem = listBox1.Items[0];
 			// Width 0 is left for the drop-down host to set; the height shows eight rows.
