@@ -326,6 +326,7 @@ Public Class FrmConnectionInfo
                                    txtUserName.Text, _
                                    txtPassword.Text) Then
             subSaveConnectionInfo("TS_ICI")
+            Me.Enabled = True
             Me.Close()
         Else
             MessageBox.Show("اطلاعات درست نیست. اتصال انجام نشد", "", MessageBoxButtons.OK, MessageBoxIcon.Error)

@@ -20,8 +20,7 @@ Public Class SqlStandIn
             Directory.CreateDirectory(Path.GetDirectoryName(file))
             IO.File.WriteAllText(file, script.Value)
         Next
-        Dim config As String = Path.GetFileName(Path.GetDirectoryName(Path.GetDirectoryName(AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c) & "/")))
-        Dim dll As String = Path.Combine(Programs.RepositoryRoot(), "stubs", "SqlServer", "bin", config, "net10.0", "SqlServer.dll")
+        Dim dll As String = Path.Combine(Programs.BuildOutput("stubs/SqlServer", "net10.0"), "SqlServer.dll")
         Dim info As New ProcessStartInfo("dotnet", String.Format("""{0}"" --port 0 --data ""{1}"" --seed ""{2}"" --login {3} --password {4}", dll, Path.Combine(Folder, "data"), Path.Combine(Folder, "seed"), Login, Password))
         info.UseShellExecute = False
         info.RedirectStandardOutput = True
@@ -67,6 +66,12 @@ Public Module Programs
         Return folder
     End Function
 
+    ''' <summary>A project's output folder, built in the tests' own configuration.</summary>
+    Public Function BuildOutput(ByVal project As String, ByVal framework As String) As String
+        Dim config As String = Path.GetFileName(Path.GetDirectoryName(AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)))
+        Return Path.Combine(RepositoryRoot(), project, "bin", config, framework)
+    End Function
+
     Public Function Start(ByVal exe As String, ByVal workingFolder As String, ByVal ParamArray args() As String) As Process
         Dim info As New ProcessStartInfo("mono", """" & exe & """ " & String.Join(" ", args.Select(Function(a) """" & a & """")))
         info.UseShellExecute = False
@@ -87,24 +92,34 @@ Public Module Programs
         End Using
     End Function
 
-    ''' <summary>Waits for a window of the process with exactly this title and returns its id.</summary>
-    Public Function WaitForWindow(ByVal program As Process, ByVal title As String, Optional ByVal seconds As Integer = 30) As String
-        Dim until As Date = Now.AddSeconds(seconds)
-        While Now < until
-            Dim found As String = Xdotool("search --name ""^" & title & "$""")
-            If found <> "" Then Return found.Split(ControlChars.Lf)(0)
-            If program.HasExited Then Exit While
-            Threading.Thread.Sleep(200)
-        End While
-        Throw New TimeoutException("no window """ & title & """")
+    ''' <summary>The shown top-level window with exactly this title, or "".</summary>
+    Public Function FindWindow(ByVal title As String) As String
+        For Each window As String In Xdotool("search --maxdepth 1 --onlyvisible --name """"").Split(ControlChars.Lf)
+            If window <> "" AndAlso Xdotool("getwindowname " & window) = title Then Return window
+        Next
+        Return ""
     End Function
 
+    ''' <summary>Waits while the program runs for its window with this title and returns its id.</summary>
+    Public Function WaitForWindow(ByVal program As Process, ByVal title As String) As String
+        Dim window As String = ""
+        WaitFor(Function()
+                    window = FindWindow(title)
+                    Return window <> "" OrElse program.HasExited
+                End Function)
+        If window = "" Then Throw New TimeoutException("no window """ & title & """")
+        Return window
+    End Function
+
+    ''' <summary>Presses Enter in the window once it has settled.</summary>
     Public Sub PressEnter(ByVal window As String)
+        Threading.Thread.Sleep(500)
         Xdotool("windowfocus --sync " & window)
         Xdotool("key Return")
     End Sub
 
     Public Sub Click(ByVal window As String, ByVal x As Integer, ByVal y As Integer)
+        Threading.Thread.Sleep(500)
         Xdotool("mousemove --window " & window & " " & x & " " & y)
         Xdotool("click 1")
     End Sub
