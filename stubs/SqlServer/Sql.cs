@@ -28,23 +28,15 @@ public partial class Session {
 		db.CreateCollation("arabic_cs_ai", (a, b) => string.CompareOrdinal(a, b));
 		db.CreateFunction("tsql_left", (string s, long n) => s?.Substring(0, (int)Math.Min(n, s.Length)));
 		db.CreateFunction("serverproperty", (string p) => p.Equals("MachineName", StringComparison.OrdinalIgnoreCase) ? Environment.MachineName : null);
-		Run("PRAGMA busy_timeout = 30000");
+		Query("PRAGMA busy_timeout = 30000");
 		foreach(string file in Directory.GetFiles(folder, "*.db")) Attach(file, Path.GetFileNameWithoutExtension(file));
-		Run("ATTACH ':memory:' AS sys; CREATE TABLE sys.databases(name TEXT, database_id INTEGER)");
+		Query("ATTACH ':memory:' AS sys");
+		Query("CREATE TABLE sys.databases(name TEXT, database_id INTEGER)");
 	}
 
 	void Attach(string file, string alias) {
-		using SqliteCommand c = db.CreateCommand();
-		c.CommandText = "ATTACH @f AS [" + alias + "]";
-		c.Parameters.AddWithValue("@f", file);
-		c.ExecuteNonQuery();
+		Query("ATTACH @f AS [" + alias + "]", "@f", file);
 		schemas.Add(alias);
-	}
-
-	void Run(string sql) {
-		using SqliteCommand c = db.CreateCommand();
-		c.CommandText = sql;
-		c.ExecuteNonQuery();
 	}
 
 	void CloseDatabase() {
@@ -59,7 +51,7 @@ public partial class Session {
 
 	void Transaction(string verb) {
 		try {
-			Run(verb);
+			Query(verb);
 		} catch(SqliteException e) {
 			if(verb != "ROLLBACK") throw new SqlError(3902, 16, e.Message);
 		}
@@ -262,15 +254,10 @@ public partial class Session {
 	}
 
 	void ListDatabases() {
-		Run("DELETE FROM sys.databases");
+		Query("DELETE FROM sys.databases");
 		int id = 1;
-		foreach(string d in Directory.GetDirectories(options.Data).OrderBy(d => d, StringComparer.Ordinal)) {
-			using SqliteCommand c = db.CreateCommand();
-			c.CommandText = "INSERT INTO sys.databases VALUES (@n, @i)";
-			c.Parameters.AddWithValue("@n", Path.GetFileName(d));
-			c.Parameters.AddWithValue("@i", id++);
-			c.ExecuteNonQuery();
-		}
+		foreach(string d in Directory.GetDirectories(options.Data).OrderBy(d => d, StringComparer.Ordinal))
+			Query("INSERT INTO sys.databases VALUES (@n, @i)", "@n", Path.GetFileName(d), "@i", id++);
 	}
 
 	/// <summary>
@@ -284,7 +271,7 @@ public partial class Session {
 		if(schema == null || !schemas.Contains(schema)) throw new SqlError(4902, 16, "Cannot find the object \"" + string.Join(".", parts) + "\" because it does not exist or you do not have permissions.");
 		bool all = Upper(trigger) == "ALL";
 		string q = "[" + schema + "]";
-		Run("CREATE TABLE IF NOT EXISTS " + q + ".__disabled_triggers(name TEXT PRIMARY KEY, tbl TEXT, sql TEXT)");
+		Query("CREATE TABLE IF NOT EXISTS " + q + ".__disabled_triggers(name TEXT PRIMARY KEY, tbl TEXT, sql TEXT)");
 		string from = enable ? q + ".__disabled_triggers WHERE tbl = @t" : q + ".sqlite_master WHERE type = 'trigger' AND tbl_name = @t";
 		List<string[]> found = new List<string[]>();
 		using(SqliteCommand c = db.CreateCommand()) {
@@ -299,11 +286,11 @@ public partial class Session {
 			throw new SqlError(1088, 16, "Cannot find the object \"" + trigger + "\" because it does not exist or you do not have permissions.");
 		foreach(string[] t in found) {
 			if(enable) {
-				Run(Regex.Replace(t[1], @"^\s*CREATE\s+TRIGGER\s+", "CREATE TRIGGER " + q + ".", RegexOptions.IgnoreCase));
+				Query(Regex.Replace(t[1], @"^\s*CREATE\s+TRIGGER\s+", "CREATE TRIGGER " + q + ".", RegexOptions.IgnoreCase));
 				Query("DELETE FROM " + q + ".__disabled_triggers WHERE name = @n", "@n", t[0]);
 			} else {
 				Query("INSERT OR REPLACE INTO " + q + ".__disabled_triggers VALUES (@n, @t, @s)", "@n", t[0], "@t", table, "@s", t[1]);
-				Run("DROP TRIGGER " + q + ".[" + t[0] + "]");
+				Query("DROP TRIGGER " + q + ".[" + t[0] + "]");
 			}
 		}
 	}

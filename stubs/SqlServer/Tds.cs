@@ -44,7 +44,7 @@ public partial class Session {
 				switch(type) {
 					case 0x12: PreLogin(); break;
 					case 0x10: if(!Login(msg)) return; break;
-					case 0x01: Batch(Encoding.Unicode.GetString(msg, SkipHeaders(msg), msg.Length - SkipHeaders(msg))); break;
+					case 0x01: Batch(Encoding.Unicode.GetString(msg[SkipHeaders(msg)..])); break;
 					case 0x03: Rpc(msg); break;
 					case 0x0E: TransactionRequest(msg); break;
 					case 0x06: Done(0xFD, 0x20, 0, 0); break;
