@@ -5,10 +5,10 @@ Public Class ClsMain
 
     ''' <summary>
     ''' Arguments by position: 0 server, 1 database, 2 login, 3 password, 4 action code, 5 extra
-    ''' argument. With no arguments it exits silently.
+    ''' argument. With fewer than six arguments it exits silently.
     ''' </summary>
     Shared Sub Main()
-        If My.Application.CommandLineArgs.Count < 1 Then
+        If My.Application.CommandLineArgs.Count < 6 Then
             Exit Sub
         End If
 

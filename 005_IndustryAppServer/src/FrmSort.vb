@@ -61,6 +61,9 @@ Public Class FrmSort
         If useTrans Then
             trn = cnn.BeginTransaction(IsolationLevel.ReadCommitted)
         End If
+        Dim strEnableTriggers As String = "ALTER TABLE acc.tblVoucherDtl ENABLE TRIGGER trgVoucherDtlDelete " & _
+                                          "ALTER TABLE acc.tblVoucherDtl ENABLE TRIGGER trgVoucherDtlInsert " & _
+                                          "ALTER TABLE acc.tblVoucherDtl ENABLE TRIGGER trgVoucherDtlUpdate "
         Try
             cmd.Transaction = trn
 
@@ -72,11 +75,11 @@ Public Class FrmSort
             If bolHasProcesssInfo Then
                 ' Removes a header only when no detail row matches it on all four of ProcessID,
                 ' ProcessNo, FiscalYear and SerialNo.
-                cmd.CommandText = " DELETE FROM inv.tblStorageDocsHdr " & _
-                                  " WHERE	inv.tblStorageDocsHdr.ProcessID	NOT IN(SELECT D.ProcessID  FROM inv.tblStorageDocsDtl D WHERE inv.tblStorageDocsHdr.ProcessNo = D.ProcessNo AND   inv.tblStorageDocsHdr.FiscalYear = D.FiscalYear AND   inv.tblStorageDocsHdr.SerialNo = D.SerialNo ) " & _
-                                  " AND inv.tblStorageDocsHdr.ProcessNo NOT IN(SELECT ProcessNo  FROM inv.tblStorageDocsDtl D WHERE inv.tblStorageDocsHdr.ProcessID = D.ProcessID AND  inv.tblStorageDocsHdr.FiscalYear = D.FiscalYear AND  inv.tblStorageDocsHdr.SerialNo = D.SerialNo ) " & _
-                                  " AND inv.tblStorageDocsHdr.FiscalYear NOT IN(SELECT FiscalYear FROM inv.tblStorageDocsDtl D WHERE inv.tblStorageDocsHdr.ProcessID = D.ProcessID AND  inv.tblStorageDocsHdr.ProcessNo = D.ProcessNo AND  inv.tblStorageDocsHdr.SerialNo = D.SerialNo ) " & _
-                                  " AND inv.tblStorageDocsHdr.SerialNo NOT IN(SELECT SerialNo FROM inv.tblStorageDocsDtl D WHERE inv.tblStorageDocsHdr.ProcessID = D.ProcessID AND  inv.tblStorageDocsHdr.ProcessNo = D.ProcessNo AND  inv.tblStorageDocsHdr.FiscalYear = D.FiscalYear ) "
+                cmd.CommandText = " DELETE FROM " & strMainTable & " " & _
+                                  " WHERE	" & strMainTable & ".ProcessID	NOT IN(SELECT D.ProcessID  FROM " & DtlTableName & " D WHERE " & strMainTable & ".ProcessNo = D.ProcessNo AND   " & strMainTable & ".FiscalYear = D.FiscalYear AND   " & strMainTable & ".SerialNo = D.SerialNo ) " & _
+                                  " AND " & strMainTable & ".ProcessNo NOT IN(SELECT ProcessNo  FROM " & DtlTableName & " D WHERE " & strMainTable & ".ProcessID = D.ProcessID AND  " & strMainTable & ".FiscalYear = D.FiscalYear AND  " & strMainTable & ".SerialNo = D.SerialNo ) " & _
+                                  " AND " & strMainTable & ".FiscalYear NOT IN(SELECT FiscalYear FROM " & DtlTableName & " D WHERE " & strMainTable & ".ProcessID = D.ProcessID AND  " & strMainTable & ".ProcessNo = D.ProcessNo AND  " & strMainTable & ".SerialNo = D.SerialNo ) " & _
+                                  " AND " & strMainTable & ".SerialNo NOT IN(SELECT SerialNo FROM " & DtlTableName & " D WHERE " & strMainTable & ".ProcessID = D.ProcessID AND  " & strMainTable & ".ProcessNo = D.ProcessNo AND  " & strMainTable & ".FiscalYear = D.FiscalYear ) "
 
 
                 cmd.ExecuteNonQuery()
@@ -216,18 +219,16 @@ Public Class FrmSort
 
             Next
 
-            cmd.CommandText = "ALTER TABLE acc.tblVoucherDtl ENABLE TRIGGER trgVoucherDtlDelete " & _
-                              "ALTER TABLE acc.tblVoucherDtl ENABLE TRIGGER trgVoucherDtlInsert " & _
-                              "ALTER TABLE acc.tblVoucherDtl ENABLE TRIGGER trgVoucherDtlUpdate "
+            cmd.CommandText = strEnableTriggers
             If cmd.Connection.State = ConnectionState.Closed Then cmd.Connection.Open()
             cmd.ExecuteNonQuery()
 
             If Not trn Is Nothing Then trn.Commit()
 
         Catch ex As Exception
-            ' Rolls back only when a transaction exists. The finish log and 100 percent progress
-            ' below still run after a failure.
-            If Not trn Is Nothing Then trn.Rollback()
+            ' Rolls back when a transaction exists; without one, the triggers disabled above are
+            ' enabled again. The finish log and 100 percent progress below still run after a failure.
+            If Not trn Is Nothing Then trn.Rollback() Else cmd.CommandText = strEnableTriggers : cmd.ExecuteNonQuery()
             MsgBox("خطا: " & ex.Message)
         End Try
 

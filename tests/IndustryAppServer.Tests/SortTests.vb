@@ -18,7 +18,12 @@ Public Class SortTests
         "CREATE TABLE tblTransferDocsHdr(ID INTEGER PRIMARY KEY, SerialNo INT, OldSerialNo INT, DocDate TEXT);" &
         "INSERT INTO tblTransferDocsHdr VALUES (1, 1, 1, '1401/11/01'), (2, 2, 2, '1402/03/05'), (3, 3, 3, '1402/01/20'), (4, 4, 4, '1402/02/02'), (5, 5, 5, '1402/04/04');" &
         "CREATE TABLE tblTransferDocsDtl(ID INTEGER PRIMARY KEY, SerialNo INT);" &
-        "INSERT INTO tblTransferDocsDtl VALUES (1, 1), (2, 2), (3, 3), (4, 4);"
+        "INSERT INTO tblTransferDocsDtl VALUES (1, 1), (2, 2), (3, 3), (4, 4);" &
+        "CREATE TABLE tblReceiptDocsHdr(ID INTEGER PRIMARY KEY, ProcessID INT, ProcessNo INT, FiscalYear INT, SerialNo INT, OldSerialNo INT, DocDate TEXT);" &
+        "INSERT INTO tblReceiptDocsHdr VALUES (1, 3, 1, 1402, 1, 1, '1402/02/01'), (2, 3, 1, 1402, 2, 2, '1402/03/01');" &
+        "CREATE TABLE tblReceiptDocsDtl(ID INTEGER PRIMARY KEY, ProcessID INT, ProcessNo INT, FiscalYear INT, SerialNo INT);" &
+        "INSERT INTO tblReceiptDocsDtl VALUES (1, 3, 1, 1402, 1);" &
+        "CREATE TABLE tblOrderDocsHdr(ID INTEGER PRIMARY KEY, SerialNo INT, DocDate TEXT); CREATE TABLE tblOrderDocsDtl(ID INTEGER PRIMARY KEY, SerialNo INT);"
     Const Accounts As String =
         "CREATE TABLE tblVoucherDtl(ID INTEGER PRIMARY KEY, Amount INT); CREATE TABLE tblVoucherLog(Action TEXT);" &
         "CREATE TRIGGER trgVoucherDtlInsert AFTER INSERT ON tblVoucherDtl BEGIN INSERT INTO tblVoucherLog VALUES ('insert'); END;" &
@@ -52,6 +57,13 @@ Public Class SortTests
         Return File.ReadAllText(log)
     End Function
 
+    ''' <summary>Runs a sort that fails, closes its error message and waits for the finish log.</summary>
+    Private Sub FailingSort(ByVal extra As String)
+        Run(server.Server, Database, SqlStandIn.Login, SqlStandIn.Password, "1", extra)
+        PressEnter(WaitForWindow(program, "IndustryAppServer"))
+        Assert.True(WaitFor(Function() File.Exists(log) AndAlso File.ReadAllText(log).Contains("Sort Finished")))
+    End Sub
+
     Private Function Serials(ByVal table As String) As List(Of Object)
         Return server.Column(Database, "SELECT OldSerialNo FROM " & table & " ORDER BY ID")
     End Function
@@ -84,11 +96,25 @@ Public Class SortTests
     Public Sub AnErrorInsideTheTransactionRollsEverythingBack()
         ' Without trgVoucherDtlUpdate the third ALTER TABLE fails, after the delete and two disables.
         StartServer(Accounts.Replace("CREATE TRIGGER trgVoucherDtlUpdate AFTER UPDATE ON tblVoucherDtl BEGIN INSERT INTO tblVoucherLog VALUES ('update'); END;", ""))
-        Run(server.Server, Database, SqlStandIn.Login, SqlStandIn.Password, "1", "inv.tblStorageDocsHdr@0@1@0@1402@1")
-        PressEnter(WaitForWindow(program, "IndustryAppServer"))
-        Assert.True(WaitFor(Function() File.Exists(log) AndAlso File.ReadAllText(log).Contains("Sort Finished")))
+        FailingSort("inv.tblStorageDocsHdr@0@1@0@1402@1")
         Assert.Equal(New Object() {1, 2, 3, 4, 1, 2, 9, 2, 1}, Serials("inv.tblStorageDocsHdr").ToArray())
         Assert.Equal({"trgVoucherDtlDelete", "trgVoucherDtlInsert"}, Triggers())
+    End Sub
+
+    <Fact>
+    Public Sub AnErrorWithoutATransactionEnablesTheTriggersAgain()
+        ' tblOrderDocsHdr has no OldSerialNo, so the first query after the disables fails.
+        StartServer()
+        FailingSort("inv.tblOrderDocsHdr@1402/01/01@1@0@1402@0")
+        Assert.Equal({"trgVoucherDtlDelete", "trgVoucherDtlInsert", "trgVoucherDtlUpdate"}, Triggers())
+    End Sub
+
+    <Fact>
+    Public Sub SortDeletesHeadersWithoutDetailsFromTheChosenTableOnly()
+        StartServer()
+        Sort("inv.tblReceiptDocsHdr@0@1@0@1402@1")
+        Assert.Equal(New Object() {1}, Serials("inv.tblReceiptDocsHdr").ToArray())
+        Assert.Equal(9, Serials("inv.tblStorageDocsHdr").Count)
     End Sub
 
     <Theory>
@@ -103,10 +129,13 @@ Public Class SortTests
     End Sub
 
     <Fact>
-    Public Sub WithoutArgumentsOrWithAnotherActionItEndsAtOnce()
+    Public Sub WithTooFewArgumentsOrWithAnotherActionItEndsAtOnce()
         StartServer()
-        Assert.True(Run().WaitForExit(20000))
-        Assert.True(Run(server.Server, Database, SqlStandIn.Login, SqlStandIn.Password, "2", "x").WaitForExit(20000))
+        Dim five As String() = {server.Server, Database, SqlStandIn.Login, SqlStandIn.Password, "2"}
+        For Each args As String() In {New String() {}, five, five.Concat({"x"}).ToArray()}
+            Assert.True(Run(args).WaitForExit(20000))
+            Assert.Equal(0, program.ExitCode)
+        Next
         Assert.False(File.Exists(log))
     End Sub
 
