@@ -52,13 +52,13 @@ Public Class ClsConnection
         For i As Int32 = 1 To 3
             If System.IO.File.Exists(ClsConnection.INDUSTRY_CNN_INF & ClsConnection.ENCRYPT_EXTENSION) = True Then
                 str = ClsSecurity.funDecryptTextFile(ClsConnection.INDUSTRY_CNN_INF & ClsConnection.ENCRYPT_EXTENSION)
-                ' The file holds one value per line in this order: server, user, password,
-                ' company, branch.
-                PrpServerName = str.Split(vbCrLf)(0)
-                PrpSqlUserName = str.Split(vbCrLf)(1)
-                PrpSqlPassword = str.Split(vbCrLf)(2)
-                PrpCompanyName = str.Split(vbCrLf)(3)
-                PrpBranchName = str.Split(vbCrLf)(4)
+                ' The file holds one value per line, ended by CR LF or CR, in this order:
+                ' server, user, password, company, branch.
+                PrpServerName = str.Split({vbCrLf, vbCr}, StringSplitOptions.None)(0)
+                PrpSqlUserName = str.Split({vbCrLf, vbCr}, StringSplitOptions.None)(1)
+                PrpSqlPassword = str.Split({vbCrLf, vbCr}, StringSplitOptions.None)(2)
+                PrpCompanyName = str.Split({vbCrLf, vbCr}, StringSplitOptions.None)(3)
+                PrpBranchName = str.Split({vbCrLf, vbCr}, StringSplitOptions.None)(4)
                 ' Company "A" and branch "B" give the test database "TS_A_B_0000".
                 If ClsDB.funCanConnectToDB(PrpServerName, "TS" & "_" & PrpCompanyName & "_" & PrpBranchName & "_0000", PrpSqlUserName, PrpSqlPassword) = True Then
                     flgCanConnect = True
@@ -80,10 +80,10 @@ Public Class ClsConnection
 
     Public Shared Function funGetConnectionString(ByVal ServerName As String, ByVal DatabaseName As String, Optional ByVal UserName As String = "", Optional ByVal Password As String = "", Optional ByVal Timeout As Long = 600) As String
         Dim strOledbCnn As String
-        ' An empty UserName leaves credentials out of the string.
+        ' An empty UserName leaves credentials out of the string and logs in with Windows authentication.
         If UserName = "" Then
-            strOledbCnn = "workstation id=" + My.Computer.Name + ";packet size=4096;data source='" + ServerName + "';persist security info=True;"
-            ' ("S", "D") gives "...data source='S';persist security info=True;initial catalog =
+            strOledbCnn = "workstation id=" + My.Computer.Name + ";packet size=4096;data source='" + ServerName + "';integrated security=SSPI;persist security info=True;"
+            ' ("S", "D") gives "...data source='S';integrated security=SSPI;persist security info=True;initial catalog =
             ' 'D';Timeout=600". An empty DatabaseName leaves out initial catalog.
             If DatabaseName <> "" Then strOledbCnn += "initial catalog = '" + DatabaseName + "';"
             strOledbCnn += "Timeout=" + Timeout.ToString

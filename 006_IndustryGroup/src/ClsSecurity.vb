@@ -219,7 +219,7 @@ Public Class ClsSecurity
             Dim sr As IO.StreamReader = New IO.StreamReader(cryptstream)
 
             Try
-                sw.Write(sr.ReadToEnd())
+                cryptstream.CopyTo(st)
             Catch exCG As System.Security.Cryptography.CryptographicException
                 Throw New Security.Cryptography.CryptographicException
             Finally

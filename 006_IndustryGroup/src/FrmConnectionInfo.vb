@@ -100,22 +100,30 @@ Public Class FrmConnectionInfo
     End Sub
 
     ''' <summary>
-    ''' A missing file leaves the designer defaults. The file holds five CR-separated fields in the
-    ''' order server, user, password, company, branch, matching subSaveConnectionInfo. With fewer
-    ''' fields the indexing throws, and Frm_Load ignores that.
+    ''' A missing file leaves the designer defaults. The file holds five fields, separated by CR (as
+    ''' subSaveConnectionInfo writes them) or CR LF, in the order server, user, password, company,
+    ''' branch. With fewer fields the indexing throws, and Frm_Load ignores that.
     ''' </summary>
     Private Sub subLoadConnectionInfo(ByVal FileName As String)
         If System.IO.File.Exists(FileName) = False Then
             Exit Sub
         End If
         Dim strConnectionInfo As String = ClsSecurity.funDecryptTextFile(FileName)
-        cmbServerName.Text = strConnectionInfo.Split(ChrW(13))(0)
-        txtUserName.Text = strConnectionInfo.Split(ChrW(13))(1)
-        txtPassword.Text = strConnectionInfo.Split(ChrW(13))(2)
+        cmbServerName.Text = strConnectionInfo.Split({vbCrLf, vbCr}, StringSplitOptions.None)(0)
+        txtUserName.Text = strConnectionInfo.Split({vbCrLf, vbCr}, StringSplitOptions.None)(1)
+        txtPassword.Text = strConnectionInfo.Split({vbCrLf, vbCr}, StringSplitOptions.None)(2)
         ' Company and branch are added only after user and password are set, because their
         ' TextChanged handlers clear the company list.
-        cmbCompDB.Items.Add(strConnectionInfo.Split(ChrW(13))(3))
-        cmbBnchDB.Items.Add(strConnectionInfo.Split(ChrW(13))(4))
+        cmbCompDB.Items.Add(strConnectionInfo.Split({vbCrLf, vbCr}, StringSplitOptions.None)(3))
+        cmbBnchDB.Items.Add(strConnectionInfo.Split({vbCrLf, vbCr}, StringSplitOptions.None)(4))
+        ' Both are selected with their handlers off: each handler takes its list's last entry for
+        ' "<Reload ...>" and would refill the list from the server.
+        RemoveHandler cmbCompDB.SelectedIndexChanged, AddressOf cmbCompDB_SelectedIndexChanged
+        RemoveHandler cmbBnchDB.SelectedIndexChanged, AddressOf cmbBnchDB_SelectedIndexChanged
+        cmbCompDB.SelectedIndex = 0
+        cmbBnchDB.SelectedIndex = 0
+        AddHandler cmbCompDB.SelectedIndexChanged, AddressOf cmbCompDB_SelectedIndexChanged
+        AddHandler cmbBnchDB.SelectedIndexChanged, AddressOf cmbBnchDB_SelectedIndexChanged
 
     End Sub
 
@@ -154,7 +162,7 @@ Public Class FrmConnectionInfo
     End Sub
 
     Private Sub Frm_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
-        cmbServerName.Text = My.Computer.Name
+        If Not File.Exists("TS_ICI.Dll") Then cmbServerName.Text = My.Computer.Name
         txtPassword.Focus()
     End Sub
 
@@ -164,7 +172,7 @@ Public Class FrmConnectionInfo
         If Not cmbServerName.DroppedDown Then
             If cmbServerName.SelectedIndex = cmbServerName.Items.Count - 1 Then
                 subFillServerCombo()
-                cmbServerName.SelectedIndex = 0
+                If cmbServerName.Items.Count > 1 Then cmbServerName.SelectedIndex = 0
                 ' A different server invalidates the company list.
                 cmbCompDB.Items.Clear()
                 cmbCompDB.SelectedIndex = -1
@@ -188,8 +196,8 @@ Public Class FrmConnectionInfo
         If Not cmbServerName.DroppedDown Then
             If cmbServerName.Items.Count = 0 Then
                 subFillServerCombo()
-                ' Index 0 always exists after a fill, because the reload entry is always added.
-                cmbServerName.SelectedIndex = 0
+                ' Index 0 is picked only when a server was found besides the reload entry.
+                If cmbServerName.Items.Count > 1 Then cmbServerName.SelectedIndex = 0
             End If
         End If
     End Sub
@@ -197,7 +205,7 @@ Public Class FrmConnectionInfo
     Private Sub cmbServer_DropDownClosed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbServerName.DropDownClosed
         If cmbServerName.SelectedIndex = cmbServerName.Items.Count - 1 Then
             subFillServerCombo()
-            cmbServerName.SelectedIndex = 0
+            If cmbServerName.Items.Count > 1 Then cmbServerName.SelectedIndex = 0
             cmbServerName.Focus()
         End If
     End Sub
@@ -227,7 +235,7 @@ Public Class FrmConnectionInfo
         If cmbCompDB.Items.Count > 0 Then
             If cmbCompDB.SelectedIndex = cmbCompDB.Items.Count - 1 Then
                 subFillCompCombo()
-                cmbCompDB.SelectedIndex = 0
+                If cmbCompDB.Items.Count > 1 Then cmbCompDB.SelectedIndex = 0
             End If
             Try
                 subFillBnchCombo()
@@ -268,7 +276,7 @@ Public Class FrmConnectionInfo
         If cmbBnchDB.Items.Count > 0 Then
             If cmbBnchDB.SelectedIndex = cmbBnchDB.Items.Count - 1 Then
                 subFillBnchCombo()
-                cmbBnchDB.SelectedIndex = 0
+                If cmbBnchDB.Items.Count > 1 Then cmbBnchDB.SelectedIndex = 0
             End If
         End If
     End Sub
@@ -319,20 +327,23 @@ Public Class FrmConnectionInfo
         Dim tmpCursor As Cursor = Me.Cursor
         Me.Cursor = Cursors.WaitCursor
         Me.Enabled = False
-        ' The branch database name is rebuilt from its parts; e.g. company "Acme" and branch "01"
-        ' give "TS_Acme_01_0000". Settings are saved only if this connection succeeds.
-        If ClsDB.funCanConnectToDB(cmbServerName.Text, _
-                                   "TS_" & cmbCompDB.Text & "_" & cmbBnchDB.Text & "_0000", _
-                                   txtUserName.Text, _
-                                   txtPassword.Text) Then
-            subSaveConnectionInfo("TS_ICI")
+        Try
+            ' The branch database name is rebuilt from its parts; e.g. company "Acme" and branch "01"
+            ' give "TS_Acme_01_0000". Settings are saved only if this connection succeeds.
+            If ClsDB.funCanConnectToDB(cmbServerName.Text, _
+                                       "TS_" & cmbCompDB.Text & "_" & cmbBnchDB.Text & "_0000", _
+                                       txtUserName.Text, _
+                                       txtPassword.Text) Then
+                subSaveConnectionInfo("TS_ICI")
+                Me.Enabled = True
+                Me.Close()
+            Else
+                MessageBox.Show("اطلاعات درست نیست. اتصال انجام نشد", "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            End If
+        Finally
             Me.Enabled = True
-            Me.Close()
-        Else
-            MessageBox.Show("اطلاعات درست نیست. اتصال انجام نشد", "", MessageBoxButtons.OK, MessageBoxIcon.Error)
-        End If
-        Me.Enabled = True
-        Me.Cursor = tmpCursor
+            Me.Cursor = tmpCursor
+        End Try
     End Sub
 
     Private Sub btnExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExit.Click

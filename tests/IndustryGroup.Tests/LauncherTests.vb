@@ -27,8 +27,8 @@ Public Class LauncherTests
     End Function
 
     ''' <summary>Writes TS_ICI.Dll into the folder, encrypted by the launcher's own ClsSecurity.</summary>
-    Private Sub WriteConnectionFile(ByVal folder As String, ByVal password As String)
-        File.WriteAllText(Path.Combine(folder, "TS_ICI"), Saved(password))
+    Private Sub WriteConnectionFile(ByVal folder As String, ByVal password As String, Optional ByVal lineEnd As String = ControlChars.Cr)
+        File.WriteAllText(Path.Combine(folder, "TS_ICI"), Saved(password).Replace(ControlChars.Cr, lineEnd))
         ClsSecurity.funEncryptTextFile(Path.Combine(folder, "TS_ICI"), Path.Combine(folder, "TS_ICI.Dll"))
         File.Delete(Path.Combine(folder, "TS_ICI"))
     End Sub
@@ -95,6 +95,40 @@ Public Class LauncherTests
         Assert.Equal({"01", "<Reload ...>"}, Control(Of ComboBox)(dialog, "cmbBnchDB").Items.Cast(Of String)())
         Assert.Equal("01", Control(Of ComboBox)(dialog, "cmbBnchDB").Text)
         dialog.Close()
+    End Sub
+
+    <Fact>
+    Public Sub PickingReloadWithNothingToListLeavesNothingSelected()
+        Dim dialog As FrmConnectionInfo = OpenDialog(server.Server, SqlStandIn.Password)
+        Control(Of TextBox)(dialog, "txtUserName").Text = ""
+        For Each name As String In {"cmbCompDB", "cmbBnchDB"}
+            Dim combo As ComboBox = Control(Of ComboBox)(dialog, name)
+            DropDown(combo)
+            combo.SelectedIndex = 0
+            Assert.Equal({"<Reload ...>"}, combo.Items.Cast(Of String)())
+            Assert.Equal(-1, combo.SelectedIndex)
+        Next
+        dialog.Close()
+    End Sub
+
+    <Fact>
+    Public Sub TheDialogOpensOnTheSavedConnectionAndSavesItAgain()
+        WriteConnectionFile(root, SqlStandIn.Password, ControlChars.CrLf)
+        Dim dialog As New FrmConnectionInfo
+        Using watcher As New MessageWatcher
+            dialog.Show()
+            Application.DoEvents()
+            Assert.Equal(server.Server, Control(Of ComboBox)(dialog, "cmbServerName").Text)
+            Assert.Equal(SqlStandIn.Login, Control(Of TextBox)(dialog, "txtUserName").Text)
+            Control(Of Button)(dialog, "btnOk").PerformClick()
+            Assert.Empty(watcher.Texts)
+        End Using
+        Assert.Equal(Saved(SqlStandIn.Password), ClsSecurity.funDecryptTextFile("TS_ICI.Dll"))
+    End Sub
+
+    <Fact>
+    Public Sub AnEmptyUserNameLogsInWithWindowsAuthentication()
+        Assert.True(New Data.SqlClient.SqlConnectionStringBuilder(ClsConnection.funGetConnectionString(server.Server, "master")).IntegratedSecurity)
     End Sub
 
     <Fact>
@@ -186,6 +220,14 @@ Public Class LauncherTests
         Next
         Assert.False(File.Exists(Path.Combine(company, "IndustryGroup.exe")))
         Assert.EndsWith("started in " & company, File.ReadAllLines(Path.Combine(company, "industry.log"))(1))
+    End Sub
+
+    <Fact>
+    Public Sub AConnectionFileWithCrLfLineEndsLogsInToo()
+        Dim folder As String = Launcher(False)
+        WriteConnectionFile(folder, SqlStandIn.Password, ControlChars.CrLf)
+        program = Start(Path.Combine(folder, "IndustryGroup.exe"), folder)
+        WaitForWindow(program, "ورود به برنامه")
     End Sub
 
     <Fact>
