@@ -26,6 +26,7 @@ namespace DevExpress.XtraGrid.Utils {
 				// no edits leaves it untouched.
 				editingGridView.LayoutChanged();
 			}
+			selector.Dispose();
             return value;
         }
         public override System.Drawing.Design.UITypeEditorEditStyle GetEditStyle(System.ComponentModel.ITypeDescriptorContext context) {

@@ -181,6 +181,7 @@ namespace DevExpress.XtraGrid.Utils {
                 r.Height -= 1;
                 gr.FillRectangle(SystemBrushes.Window, r);
                 gr.DrawString(this.Values[e.Index].ToString(), this.Font, SystemBrushes.WindowText, r, sf);
+                sf.Dispose();
             }
         }
         private System.ComponentModel.Container components = null;
@@ -211,8 +212,11 @@ namespace DevExpress.XtraGrid.Utils {
             return base.ProcessDialogKey(keyData);
         }
         protected override void Dispose( bool disposing ) {
+			Font font = this.Font;
             base.Dispose(disposing);
 			components.Dispose();
+			// The font is the one InitializeComponent made for this panel.
+			if(disposing) font.Dispose();
 		}
 
 		void InitializeComponent() {
