@@ -37,7 +37,7 @@ namespace CRDESIGNERCTRLLib11_5
 					return;
 				foreach (_ICRDesignerCtrlEvents_SinkHelper sinkHelper in this.m_aEventSinkHelpers)
 					this.m_ConnectionPoint.Unadvise (sinkHelper.m_dwCookie);
-				Marshal.ReleaseComObject ((object) this.m_ConnectionPoint);
+				Marshal.ReleaseComObject (this.m_ConnectionPoint);
 				this.m_ConnectionPoint = null;
 				this.m_aEventSinkHelpers = null;
 			}

@@ -23,29 +23,9 @@ namespace CRDESIGNERCTRLLib11_5
 		
 		private void Init ()
 		{
-			ComTypes.IConnectionPoint tmp_ConnectionPoint = null;
-			Guid tmp_guid = new Guid (new byte[]
-				{
-					140, 
-					95, 
-					138, 
-					141, 
-					236, 
-					222, 
-					178, 
-					65, 
-					189, 
-					182, 
-					236, 
-					58, 
-					55, 
-					10, 
-					80, 
-					44
-				});
-			// Looks up the connection point for the event interface identified by the GUID above.
-			this.m_ConnectionPointContainer.FindConnectionPoint (ref tmp_guid, out tmp_ConnectionPoint);
-			this.m_ConnectionPoint = (ComTypes.IConnectionPoint) tmp_ConnectionPoint;
+			Guid eventsGuid = typeof (_ICRDesignerCtrlEvents).GUID;
+			// Looks up the connection point for the control's event interface.
+			this.m_ConnectionPointContainer.FindConnectionPoint (ref eventsGuid, out this.m_ConnectionPoint);
 			this.m_aEventSinkHelpers = new ArrayList ();
 		}
 		
@@ -101,9 +81,9 @@ namespace CRDESIGNERCTRLLib11_5
 							break;
 						// This was the last sink, so the connection point is released and both
 						// fields are cleared; the next add calls Init again.
-						Marshal.ReleaseComObject ((object) this.m_ConnectionPoint);
-						this.m_ConnectionPoint = (ComTypes.IConnectionPoint) null;
-						this.m_aEventSinkHelpers = (ArrayList) null;
+						Marshal.ReleaseComObject (this.m_ConnectionPoint);
+						this.m_ConnectionPoint = null;
+						this.m_aEventSinkHelpers = null;
 						break;
 					}
 					++index;
@@ -156,9 +136,9 @@ namespace CRDESIGNERCTRLLib11_5
 						this.m_ConnectionPoint.Unadvise (eventSinkHelper.m_dwCookie);
 						if (count > 1)
 							break;
-						Marshal.ReleaseComObject ((object) this.m_ConnectionPoint);
-						this.m_ConnectionPoint = (ComTypes.IConnectionPoint) null;
-						this.m_aEventSinkHelpers = (ArrayList) null;
+						Marshal.ReleaseComObject (this.m_ConnectionPoint);
+						this.m_ConnectionPoint = null;
+						this.m_aEventSinkHelpers = null;
 						break;
 					}
 					++index;
@@ -211,9 +191,9 @@ namespace CRDESIGNERCTRLLib11_5
 						this.m_ConnectionPoint.Unadvise (eventSinkHelper.m_dwCookie);
 						if (count > 1)
 							break;
-						Marshal.ReleaseComObject ((object) this.m_ConnectionPoint);
-						this.m_ConnectionPoint = (ComTypes.IConnectionPoint) null;
-						this.m_aEventSinkHelpers = (ArrayList) null;
+						Marshal.ReleaseComObject (this.m_ConnectionPoint);
+						this.m_ConnectionPoint = null;
+						this.m_aEventSinkHelpers = null;
 						break;
 					}
 					++index;
@@ -227,13 +207,12 @@ namespace CRDESIGNERCTRLLib11_5
 		}
 
 
-																		public void Dispose()
-																		{
-																			Finalize();
-																			// Finalize has already run explicitly, so the
-																			// finalizer is suppressed to keep it from running a
-																			// second time.
-																			GC.SuppressFinalize(this);
-																		}
+		public void Dispose()
+		{
+			Finalize();
+			// Finalize has already run explicitly, so the finalizer is suppressed to keep it from
+			// running a second time.
+			GC.SuppressFinalize(this);
+		}
 	}
 }
