@@ -150,10 +150,10 @@ namespace DevExpress.XtraGrid.Utils {
             }
             protected override void OnDrawItem(DrawItemEventArgs e) {
                 Graphics gr = e.Graphics;
-				Brush[] main = new Brush[] { SystemBrushes.Control, SystemBrushes.Highlight };
-				Brush[] str =  new Brush[] { SystemBrushes.ControlText, SystemBrushes.HighlightText };
+				Brush[] backBrushes = new Brush[] { SystemBrushes.Control, SystemBrushes.Highlight };
+				Brush[] textBrushes = new Brush[] { SystemBrushes.ControlText, SystemBrushes.HighlightText };
                 // Used as an index into the brush arrays: 0 is normal, 1 is focused.
-                int isFocused = (int)((e.State & DrawItemState.Focus) != 0 ? 1 : 0);
+                int isFocused = (e.State & DrawItemState.Focus) != 0 ? 1 : 0;
                 if((e.State & DrawItemState.Focus) != 0) {
                     CheckEditorPos();
                 }
@@ -174,9 +174,9 @@ namespace DevExpress.XtraGrid.Utils {
                 gr.FillRectangle(SystemBrushes.ControlDark, r);
                 r1.Height -= 1;
                 r1.Width -= 1;
-                string str2 = this.Items[e.Index].ToString();
-                gr.FillRectangle(main[isFocused], r1);
-                gr.DrawString(str2, this.Font, str[isFocused], r1, sf);
+                string caption = this.Items[e.Index].ToString();
+                gr.FillRectangle(backBrushes[isFocused], r1);
+                gr.DrawString(caption, this.Font, textBrushes[isFocused], r1, sf);
                 r = GetValueRectangle(e.Index);
                 r.Height -= 1;
                 gr.FillRectangle(SystemBrushes.Window, r);
