@@ -141,10 +141,10 @@ Public Class FrmSort
 
             adp.Fill(MainProcessMaxID)
 
-            ' The loop shares 90 percent of the bar, and each group makes five calls of rowCount /
-            ' 5. With 3 groups each call adds 6. The final 100 is set after the loop. With no
-            ' groups the division gives infinity, but the loop body never runs.
-            Dim rowCount As Double = 90.0 / MainProcess.Rows.Count
+            ' Each group's share of the 90 percent the loop fills, added in five calls of
+            ' GroupProgress / 5. With 3 groups each call adds 6. The final 100 is set after the loop.
+            ' With no groups the division gives infinity, but the loop body never runs.
+            Dim GroupProgress As Double = 90.0 / MainProcess.Rows.Count
 
 
             For i As Integer = 0 To MainProcess.Rows.Count - 1
@@ -184,7 +184,7 @@ Public Class FrmSort
                     lblAction.Text = "ProcessID = " & PreProcessID & ", ProcessNo = " & PreProcessNo & ", FiscalYear = " & PreFiscalYear
                 End If
 
-                subProgressAll(rowCount / 5.0)
+                subProgressAll(GroupProgress / 5.0)
 
                 dtbTemp.Clear()
                 ' First pass: in DocDate, SerialNo order, numbers start above MaxSerialNo +
@@ -199,9 +199,9 @@ Public Class FrmSort
                 Next
                 adp.Update(dtbMain)
                 dtbMain.AcceptChanges()
-                subProgressAll(rowCount / 5.0)
+                subProgressAll(GroupProgress / 5.0)
 
-                subProgressAll(rowCount / 5.0)
+                subProgressAll(GroupProgress / 5.0)
 
                 dtbTemp.Clear()
                 ' Second pass subtracts MaxSerialNo, so the same rows end at 21, 22, 23 ..., right
@@ -211,9 +211,9 @@ Public Class FrmSort
                 Next
                 adp.Update(dtbMain)
                 dtbMain.AcceptChanges()
-                subProgressAll(rowCount / 5.0)
+                subProgressAll(GroupProgress / 5.0)
 
-                subProgressAll(rowCount / 5.0)
+                subProgressAll(GroupProgress / 5.0)
 
                 If cmd.Connection.State = ConnectionState.Closed Then cmd.Connection.Open()
 
