@@ -79,20 +79,20 @@ Public Class ClsConnection
     End Sub
 
     Public Shared Function funGetConnectionString(ByVal ServerName As String, ByVal DatabaseName As String, Optional ByVal UserName As String = "", Optional ByVal Password As String = "", Optional ByVal Timeout As Long = 600) As String
-        Dim strOledbCnn As String
+        Dim strCnn As String
         ' An empty UserName leaves credentials out of the string and logs in with Windows authentication.
         If UserName = "" Then
-            strOledbCnn = "workstation id=" + My.Computer.Name + ";packet size=4096;data source='" + ServerName + "';integrated security=SSPI;persist security info=True;"
+            strCnn = "workstation id=" + My.Computer.Name + ";packet size=4096;data source='" + ServerName + "';integrated security=SSPI;persist security info=True;"
             ' ("S", "D") gives "...data source='S';integrated security=SSPI;persist security info=True;initial catalog =
             ' 'D';Timeout=600". An empty DatabaseName leaves out initial catalog.
-            If DatabaseName <> "" Then strOledbCnn += "initial catalog = '" + DatabaseName + "';"
-            strOledbCnn += "Timeout=" + Timeout.ToString
+            If DatabaseName <> "" Then strCnn += "initial catalog = '" + DatabaseName + "';"
+            strCnn += "Timeout=" + Timeout.ToString
         Else
-            strOledbCnn = "workstation id=" + My.Computer.Name + ";packet size=4096;user id=" + UserName + ";password=" + Password + ";data source='" + ServerName + "';persist security info=False;"
-            If DatabaseName <> "" Then strOledbCnn += "initial catalog = '" + DatabaseName + "';"
-            strOledbCnn += "Timeout=" + Timeout.ToString
+            strCnn = "workstation id=" + My.Computer.Name + ";packet size=4096;user id=" + UserName + ";password=" + Password + ";data source='" + ServerName + "';persist security info=False;"
+            If DatabaseName <> "" Then strCnn += "initial catalog = '" + DatabaseName + "';"
+            strCnn += "Timeout=" + Timeout.ToString
         End If
-        Return strOledbCnn
+        Return strCnn
     End Function
 
     Public Shared Function funServerHostName() As String

@@ -63,13 +63,13 @@ Public Class ClsSecurity
 
     Public Shared Function funEncryptBinFile(ByVal SourceFile As String, ByVal TargetFile As String) As Boolean
 
-        Return subReverseFile(SourceFile, TargetFile)
+        Return funReverseFile(SourceFile, TargetFile)
 
     End Function
 
     Public Shared Function funDecryptBinFile(ByVal SourceFile As String, ByVal TargetFile As String) As Boolean
 
-        Return subReverseFile(SourceFile, TargetFile)
+        Return funReverseFile(SourceFile, TargetFile)
 
     End Function
 
@@ -109,14 +109,14 @@ Public Class ClsSecurity
 
             Dim EncryptedFileStream As IO.FileStream = New IO.FileStream(TargetFile, IO.FileMode.Create, IO.FileAccess.Write)
             EncryptedFileStream.SetLength(0)
-            Dim cryptstream01 As CryptoStream = New CryptoStream(EncryptedFileStream, MyAlg.CreateEncryptor, CryptoStreamMode.Write)
+            Dim cryptstream As CryptoStream = New CryptoStream(EncryptedFileStream, MyAlg.CreateEncryptor, CryptoStreamMode.Write)
 
-            cryptstream01.Write(btaBuffer, 0, btaBuffer.Length)
-            cryptstream01.FlushFinalBlock()
-            cryptstream01.Flush()
-            cryptstream01.Close()
-            cryptstream01.Dispose()
-            cryptstream01 = Nothing
+            cryptstream.Write(btaBuffer, 0, btaBuffer.Length)
+            cryptstream.FlushFinalBlock()
+            cryptstream.Flush()
+            cryptstream.Close()
+            cryptstream.Dispose()
+            cryptstream = Nothing
 
             MyAlg = Nothing
 
@@ -290,7 +290,7 @@ Public Class ClsSecurity
     End Function
 
 
-    Private Shared Function subReverseFile(ByVal strSourceFile As String, ByVal strTargetFile As String) As Boolean
+    Private Shared Function funReverseFile(ByVal strSourceFile As String, ByVal strTargetFile As String) As Boolean
 
         Dim bt As Byte
         Dim ari As Byte()

@@ -141,9 +141,9 @@ Public Class FrmConnectionInfo
         ' ".Dll" is removed before writing, and the plain file is deleted afterwards. Frm_Load
         ' reads the resulting "TS_ICI.Dll".
         File.WriteAllText(FileName, strConnectionInfo)
-        File.Delete(FileName & ".Dll")
+        File.Delete(FileName & ClsConnection.ENCRYPT_EXTENSION)
 
-        ClsSecurity.funEncryptTextFile(FileName, FileName & ".Dll")
+        ClsSecurity.funEncryptTextFile(FileName, FileName & ClsConnection.ENCRYPT_EXTENSION)
         File.Delete(FileName)
     End Sub
 
@@ -153,7 +153,7 @@ Public Class FrmConnectionInfo
 
     Private Sub Frm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
-            subLoadConnectionInfo("TS_ICI.Dll")
+            subLoadConnectionInfo(ClsConnection.INDUSTRY_CNN_INF & ClsConnection.ENCRYPT_EXTENSION)
         Catch ex As Exception
 
         End Try
@@ -162,7 +162,7 @@ Public Class FrmConnectionInfo
     End Sub
 
     Private Sub Frm_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
-        If Not File.Exists("TS_ICI.Dll") Then cmbServerName.Text = My.Computer.Name
+        If Not File.Exists(ClsConnection.INDUSTRY_CNN_INF & ClsConnection.ENCRYPT_EXTENSION) Then cmbServerName.Text = My.Computer.Name
         txtPassword.Focus()
     End Sub
 
@@ -334,7 +334,7 @@ Public Class FrmConnectionInfo
                                        "TS_" & cmbCompDB.Text & "_" & cmbBnchDB.Text & "_0000", _
                                        txtUserName.Text, _
                                        txtPassword.Text) Then
-                subSaveConnectionInfo("TS_ICI")
+                subSaveConnectionInfo(ClsConnection.INDUSTRY_CNN_INF)
                 Me.Enabled = True
                 Me.Close()
             Else

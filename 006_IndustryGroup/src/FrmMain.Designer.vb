@@ -39,7 +39,7 @@ Partial Class FrmMain
         Me.cmbDatabases.FlatStyle = System.Windows.Forms.FlatStyle.Flat
         Me.cmbDatabases.FormattingEnabled = True
         Me.cmbDatabases.Location = New System.Drawing.Point(133, 22)
-        Me.cmbDatabases.Name = "cmbCompDB"
+        Me.cmbDatabases.Name = "cmbDatabases"
         Me.cmbDatabases.RightToLeft = System.Windows.Forms.RightToLeft.Yes
         Me.cmbDatabases.Size = New System.Drawing.Size(264, 22)
         Me.cmbDatabases.TabIndex = 39

@@ -51,7 +51,7 @@ Public Class FrmMain
                 Next
 
                 Try
-                    Dim FileName As String = "TS_ICI"
+                    Dim FileName As String = ClsConnection.INDUSTRY_CNN_INF
                     Dim _str As String
                     _str = ClsConnection.PrpServerName
                     ' Fields are joined with CR in a fixed order (server, user, password, then two
@@ -65,8 +65,8 @@ Public Class FrmMain
 
                     File.WriteAllText(_CurrentUserPath + "\" + FileName, _str)
                     ' File.Delete does nothing when the file is absent.
-                    File.Delete(_CurrentUserPath + "\" + FileName + ".Dll")
-                    ClsSecurity.funEncryptTextFile(_CurrentUserPath + "\" + FileName, _CurrentUserPath + "\" + FileName + ".Dll")
+                    File.Delete(_CurrentUserPath + "\" + FileName + ClsConnection.ENCRYPT_EXTENSION)
+                    ClsSecurity.funEncryptTextFile(_CurrentUserPath + "\" + FileName, _CurrentUserPath + "\" + FileName + ClsConnection.ENCRYPT_EXTENSION)
                     File.Delete(_CurrentUserPath + "\" + FileName)
                 Catch ex As Exception
                     MessageBox.Show("فایل <ts_ici.dll> ایجاد نشد")
